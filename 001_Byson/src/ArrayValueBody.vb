@@ -50,7 +50,7 @@ Public Class ArrayValueBody
         If Not IsNothing(_arrayType) Then
             ' Rebuilds through a List of the element type and its ToArray, so an Integer() comes
             ' back as Integer(), not Object(). Without a type, the result is Nothing.
-            Dim creator As Object = BysonMap.DynamicCreateGenericType(GetType(List(Of )), _arrayType.GetElementType())
+            Dim creator As Object = BysonMap.DynamicCreateGenericType(GetType(List(Of )), {_arrayType.GetElementType()})
             If Not IsNothing(creator) Then
                 Dim AddMethod As Reflection.MethodInfo = creator.GetType().GetMethod("Add")
                 If Not IsNothing(AddMethod) Then

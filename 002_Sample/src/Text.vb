@@ -50,7 +50,7 @@ Public Class Text
         End Set
     End Property
 
-    Public Property a As String
+    Public Property Content As String
         Get
             Return _text
         End Get
