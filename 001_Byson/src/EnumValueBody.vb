@@ -2,9 +2,10 @@ Public Class EnumValueBody
     Inherits ValueBody
     ''' <summary>
     ''' Only the number is stored, not the enum type. ResolveValue returns a plain Integer, which
-    ''' the caller must convert back to the enum.
+    ''' the caller must convert back to the enum. The parameter is [Enum], so any enum value binds
+    ''' to it when the body is built by reflection.
     ''' </summary>
-    Public Sub New(value As Integer)
+    Public Sub New(value As [Enum])
         MyBase.New(value)
     End Sub
     Public Function GetValue() As Integer
