@@ -1,6 +1,7 @@
 Imports System.Drawing
 Imports System.IO
 Imports System.Reflection
+Imports System.Runtime.Serialization
 Imports Byson
 Imports Sample
 Imports Xunit
@@ -170,5 +171,60 @@ Public Class StorageTests
             End If
             Assert.Equal(expected, fi.GetValue(back))
         Next
+    End Sub
+    <Fact>
+    Public Sub Streams_end_where_their_writer_stopped()
+        Dim storage As New MyStorage
+        Dim stream As New MemoryStream
+        For Each content As String In {"one", "two"}
+            Dim doc As New Document
+            doc.List.Add(Note(New FontSize("Small", 8), New FontColor("Red", Color.Red), 1, 2, content))
+            storage.Write(stream, doc)
+        Next
+        stream.Position = 0
+        Assert.Equal("one", CType(storage.Read(stream), Document).List(0).Content)
+        Assert.Equal("two", CType(storage.Read(stream), Document).List(0).Content)
+
+        ' Without its end tag, the second read fails instead of reading on for ever.
+        Dim cut As New MemoryStream(stream.ToArray(), 0, CInt(stream.Length) - 4)
+        storage.Read(cut)
+        Dim reading As Task = Task.Run(Function() storage.Read(cut))
+        Assert.IsType(Of EndOfStreamException)(Assert.Throws(Of AggregateException)(Sub() reading.Wait(10000)).InnerException)
+    End Sub
+
+    <Fact>
+    Public Sub A_map_without_listener_skips_outside_values()
+        Dim stream As New MemoryStream
+        Call New BysonMap(GetType(FontSize).Assembly).Write(stream, New FontSize("Large", 20), 1)
+        stream.Position = 0
+        Dim back As FontSize = CType(New BysonMap(GetType(FontSize).Assembly).Read(stream), FontSize)
+        Assert.Equal(0, back.Size)
+        Assert.Equal("Large", back.ToString())
+    End Sub
+
+    <DataContract>
+    Public Class Shape
+        <DataMember> Public Name As String
+    End Class
+
+    <DataContract>
+    Public Class Grid
+        Inherits Shape
+        <DataMember> Public Cells As Integer()()
+        <DataMember> Public Rows As List(Of Long())
+    End Class
+
+    <Fact>
+    Public Sub Inherited_fields_and_nested_arrays_come_back()
+        Dim grid As New Grid With {.Name = "g", .Cells = {New Integer() {1, 2}, New Integer() {3}},
+                                   .Rows = New List(Of Long()) From {New Long() {4L, 5L}}}
+        Dim storage As New BysonStorage(5, GetType(Grid).Assembly)
+        Dim stream As New MemoryStream
+        storage.Write(stream, grid)
+        stream.Position = 0
+        Dim back As Grid = CType(storage.Read(stream), Grid)
+        Assert.Equal("g", back.Name)
+        Assert.Equal(grid.Cells, back.Cells)
+        Assert.Equal(grid.Rows, back.Rows)
     End Sub
 End Class

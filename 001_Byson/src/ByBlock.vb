@@ -32,12 +32,10 @@ Public MustInherit Class ByBlock
         Return bytes
     End Function
     ''' <summary>
-    ''' A read that finds the stream at its end gives zeros, so the tag read after EOF is the null
-    ''' value; a read cut off partway throws.
+    ''' A stream that ends before count bytes throws.
     ''' </summary>
     Private Shared Function ReadFull(stream As Stream, count As Integer) As Byte()
         Dim bytes() As Byte = ReadByte(stream, count)
-        If bytes.Length = 0 Then Return New Byte(count - 1) {}
         If bytes.Length < count Then Throw New EndOfStreamException()
         Return bytes
     End Function

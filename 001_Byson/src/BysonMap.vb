@@ -93,7 +93,7 @@ Public Class BysonMap
 
 	Private Function GetFieldInformations(t As Type, fieldMap As Dictionary(Of String, Integer)) As FieldInfo()
 		Dim fieldList As New List(Of FieldInfo)
-		Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic
+		Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.DeclaredOnly
 		While (Not IsNothing(t) AndAlso (Not t.Equals(GetType(Object))))
 			For Each m As MemberInfo In t.GetMembers(flags)
 				For Each a As [Attribute] In m.GetCustomAttributes(False)
@@ -344,6 +344,11 @@ Public Class BysonMap
 
 		Dim blocks As New List(Of ByBlock)
 		MakeBlock(o, blocks)
+		' Lists, arrays and dictionaries nested in a value take their class index only as they are
+		' written, so a first pass to no stream adds them before the class list is written.
+		For Each b As ByBlock In blocks
+			b.Write(Stream.Null, Me)
+		Next
 		PutMagic(stream, magic)
 		CType(TagBlock.CreateHeadTag(INVALID_INDEX), ByBlock).Write(stream, Me)
 

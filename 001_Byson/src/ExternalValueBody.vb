@@ -21,8 +21,9 @@ Public Class ExternalValueBody
     End Sub
     Public Overrides Sub Read(ByVal stream As System.IO.Stream, ByVal map As BysonMap)
         Dim typename As String = ByBlock.ReadString(stream)
-        ' An empty name marks a null value: Value is left as it is and the listener is not called.
-        If Not IsNothing(typename) AndAlso typename.Length > 0 Then
+        ' An empty name marks a null value, and without a listener only the name was written: in
+        ' both cases Value is left as it is and nothing more is read.
+        If Not IsNothing(typename) AndAlso typename.Length > 0 AndAlso Not IsNothing(map.GetExternalBlockListener()) Then
             Value = map.GetExternalBlockListener().Read(stream, map, typename)
         End If
     End Sub

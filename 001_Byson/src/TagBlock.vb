@@ -73,7 +73,7 @@ Public Class TagBlock
 
 	Public Overrides Sub Read(stream As Stream, map As BysonMap)
 		_no = ByBlock.ReadInteger(stream)
-		If _no <> TAG_TAIL Then
+		If _no <> TAG_TAIL AndAlso _no <> TAG_EOF Then
 			_value = New ValueBlock()
 			_value.Read(stream, map)
 		Else
