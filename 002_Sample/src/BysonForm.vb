@@ -49,6 +49,8 @@ Public Class BysonForm
                 text.Content = dlg.Value
                 _document.List.Add(text)
             End If
+            ' A form shown with ShowDialog is only hidden when it closes, so it is disposed here.
+            dlg.Dispose()
         End If
         ' This also runs after a cancel or a right click, which only costs a repaint.
         PictureBoxCanvas.Invalidate()
@@ -70,7 +72,12 @@ Public Class BysonForm
             _filename = dlg.FileName
             If _storage.IsMyFile(_filename) Then
                 ' The loaded document replaces the current one, and unsaved notes are dropped.
-                _document = _storage.Read(_filename)
+                ' A file cut short keeps the current notes and says so.
+                Try
+                    _document = _storage.Read(_filename)
+                Catch ex As EndOfStreamException
+                    MessageBox.Show(ex.Message, "byson", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                End Try
                 PictureBoxCanvas.Invalidate()
             Else
                 MessageBox.Show("It is not my file !", "byson", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
