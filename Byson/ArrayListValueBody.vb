@@ -37,9 +37,9 @@ Public Class ArrayListValueBody
     End Function
     Public Overrides Function ResolveValue() As Object
         ' Element types come from each child's tag, so a resolved list can mix types.
-        Dim ret As Object = New System.Collections.ArrayList()
+        Dim ret As New System.Collections.ArrayList()
         For Each block As ValueBlock In GetValue()
-            DirectCast(ret, Collections.ArrayList).Add(block.ResolveValue())
+            ret.Add(block.ResolveValue())
         Next
         Return ret
     End Function

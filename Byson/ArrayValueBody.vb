@@ -31,7 +31,7 @@ Public Class ArrayValueBody
         GetValue().Clear()
         ' The index is looked up in the map passed to Read, so it must agree with the map used
         ' when writing.
-        _arrayType = map.GetClass(ReadInteger((stream)))
+        _arrayType = map.GetClass(ReadInteger(stream))
         Dim length As Integer = ReadInteger(stream)
         For i As Integer = 0 To length - 1 Step 1
             Dim block As New ValueBlock()

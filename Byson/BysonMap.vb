@@ -161,16 +161,15 @@ Public Class BysonMap
 
 	Private Function GetInstanceIndex(o As Object) As Integer
 		Dim index As Integer = INVALID_INDEX
-		Dim oo As Object = o
-		If (Not _instanceIndexMap.ContainsKey(oo)) Then
+		If (Not _instanceIndexMap.ContainsKey(o)) Then
 			Dim ii As InstanceInformation = CreateInstanceInformation(o)
 			If (Not IsNothing(ii)) Then
 				_instanceArray.Add(ii)
 				index = _instanceArray.Count - 1
-				_instanceIndexMap.Add(oo, index)
+				_instanceIndexMap.Add(o, index)
 			End If
 		Else
-			_instanceIndexMap.TryGetValue(oo, index)
+			_instanceIndexMap.TryGetValue(o, index)
 		End If
 
 		Return index
@@ -186,13 +185,12 @@ Public Class BysonMap
 
 	Private Function GetFieldNameIndex(name As String) As Integer
 		Dim index As Integer = INVALID_INDEX
-		Dim o As String = name
-		If (Not _fieldNameIndexMap.ContainsKey(o)) Then
+		If (Not _fieldNameIndexMap.ContainsKey(name)) Then
 			_fieldNameArray.Add(name)
 			index = _fieldNameArray.Count - 1
-			_fieldNameIndexMap.Add(o, index)
+			_fieldNameIndexMap.Add(name, index)
 		Else
-			_fieldNameIndexMap.TryGetValue(o, index)
+			_fieldNameIndexMap.TryGetValue(name, index)
 		End If
 
 		Return index
@@ -266,8 +264,7 @@ Public Class BysonMap
 		Try
 			If Not IsNothing(o) Then
 				For Each member As Object In DirectCast(o, System.Collections.IEnumerable)
-					Dim tmp As Object = member
-					tmpList.Add(tmp)
+					tmpList.Add(member)
 				Next member
 			End If
 		Catch ex As Exception
@@ -299,7 +296,7 @@ Public Class BysonMap
 			If (IsDataContractClass(t)) Then
 				Dim index As Integer = GetInstanceIndex(o)
 				If (index <> INVALID_INDEX) Then
-					blocks.Add(CType(TagBlock.CreateHeadTag(index), ByBlock))
+					blocks.Add(TagBlock.CreateHeadTag(index))
 					Dim referenceObjectSet As New HashSet(Of Object)
 					Dim fis As FieldInfo() = GetClassInformationByInstanceIndex(index).Fields
 					For Each fi As FieldInfo In fis
@@ -311,7 +308,7 @@ Public Class BysonMap
 						blocks(blocks.Count - 1).CollectReferenceObject(referenceObjectSet)
 					Next
 
-					blocks.Add(CType(TagBlock.CreateTailTag(), ByBlock))
+					blocks.Add(TagBlock.CreateTailTag())
 
 					For Each reference As Object In referenceObjectSet
 						MakeBlock(reference, blocks)
@@ -350,7 +347,7 @@ Public Class BysonMap
 			b.Write(Stream.Null, Me)
 		Next
 		PutMagic(stream, magic)
-		CType(TagBlock.CreateHeadTag(INVALID_INDEX), ByBlock).Write(stream, Me)
+		TagBlock.CreateHeadTag(INVALID_INDEX).Write(stream, Me)
 
 		Dim classNameList As New List(Of String)
 		For Each ci As ClassInformation In _classArray

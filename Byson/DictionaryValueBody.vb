@@ -39,7 +39,7 @@ Public Class DictionaryValueBody
     Public Overrides Sub Read(stream As System.IO.Stream, map As BysonMap)
         GetValue().Clear()
         'type
-        Me._dictionaryType = map.GetClass(ReadInteger((stream)))
+        Me._dictionaryType = map.GetClass(ReadInteger(stream))
         'keylist
         Dim keyslist As New List(Of ValueBlock)
         ' This single count covers both the key list and the value list.

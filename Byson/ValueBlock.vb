@@ -73,8 +73,7 @@ Public Class ValueBlock
         Me._type = ValueType.NullValue
     End Sub
     Sub New(value As Object)
-        ' ToType returns Object, so its result is converted back to ValueType here.
-        Me._type = CType(ValueBlock.ToType(value), ValueType)
+        Me._type = ValueBlock.ToType(value)
         Me._body = ValueBlock.CreateBody(Me._type, value)
     End Sub
     Private _body As ValueBody = Nothing
@@ -109,7 +108,7 @@ Public Class ValueBlock
         Next
         Return ret
     End Function
-    Private Shared Function ToType(value As Object) As Object
+    Private Shared Function ToType(value As Object) As ValueType
         Dim c As ValueType = ValueType.NullValue
         If Not IsNothing(value) Then
             Dim isbreak As Boolean = False

@@ -34,16 +34,14 @@ Public MustInherit Class ValueBody
             Dim keysProperty As System.Reflection.PropertyInfo = dicType.GetProperty("Keys")
             Dim keysList = New List(Of ValueBlock)
             For Each item In CType(keysProperty.GetValue(dic, Nothing), System.Collections.IEnumerable)
-                Dim k = item
                 ' Each key and value becomes its own ValueBlock, so nested containers are
                 ' converted recursively here.
-                keysList.Add(New ValueBlock(k))
+                keysList.Add(New ValueBlock(item))
             Next
             Dim valuesProperty As System.Reflection.PropertyInfo = dicType.GetProperty("Values")
             Dim valuesList = New List(Of ValueBlock)
             For Each item In CType(valuesProperty.GetValue(dic, Nothing), System.Collections.IEnumerable)
-                Dim v = item
-                valuesList.Add(New ValueBlock(v))
+                valuesList.Add(New ValueBlock(item))
             Next
             For i As Integer = 0 To keysList.Count - 1 Step 1
                 Dim pair As New Pair()
