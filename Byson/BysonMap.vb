@@ -342,9 +342,10 @@ Public Class BysonMap
 		Dim blocks As New List(Of ByBlock)
 		MakeBlock(o, blocks)
 		' Lists, arrays and dictionaries nested in a value take their class index only as they are
-		' written, so a first pass to no stream adds them before the class list is written.
+		' written, so the blocks are written to a buffer first and copied after the class list.
+		Dim body As New MemoryStream()
 		For Each b As ByBlock In blocks
-			b.Write(Stream.Null, Me)
+			b.Write(body, Me)
 		Next
 		PutMagic(stream, magic)
 		TagBlock.CreateHeadTag(INVALID_INDEX).Write(stream, Me)
@@ -366,9 +367,7 @@ Public Class BysonMap
 
 		TagBlock.CreateTailTag().Write(stream, Me)
 
-		For Each b As ByBlock In blocks
-			b.Write(stream, Me)
-		Next
+		body.WriteTo(stream)
 
 		TagBlock.CreateEofTag().Write(stream, Me)
 	End Sub
